@@ -63,18 +63,17 @@ Module ReaderHost
     Private Sub ReadRack()
         Dim watch As Stopwatch = Stopwatch.StartNew()
         CheckRack()
-        Dim rows() As String = IO.File.ReadAllLines(m_RackFile)
+        Dim rows()() As String = Array.ConvertAll(IO.File.ReadAllLines(m_RackFile), Function(line) line.Split(","c))
         Dim columns As Integer = 0
-        For Each row As String In rows
-            columns = Math.Max(columns, row.Split(","c).Length)
+        For Each row() As String In rows
+            columns = Math.Max(columns, row.Length)
         Next
         Dim rack(rows.Length - 1, columns - 1) As String
         Dim codes(rows.Length * columns - 1) As String
         Dim found As Integer = 0
         For r As Integer = 0 To rows.Length - 1
-            Dim fields() As String = rows(r).Split(","c)
             For c As Integer = 0 To columns - 1
-                rack(r, c) = If(c < fields.Length, fields(c).Trim(), String.Empty)
+                rack(r, c) = If(c < rows(r).Length, rows(r)(c).Trim(), String.Empty)
                 codes(r * columns + c) = rack(r, c)
                 If rack(r, c) <> String.Empty Then found += 1
             Next

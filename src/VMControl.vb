@@ -29,7 +29,7 @@ Public Class VMControl : Inherits System.MarshalByRefObject
     Private m_RackState As Boolean = False
     Private m_Disconnecting As Boolean = False
 
-    Private m_FlatbedRackNumber As Boolean = True
+    Private m_FlatbedRackNumber As Integer = -1
     Private m_OneDimensionalRackData() As String
     Private m_RackData(,) As String
     ''' <summary>
@@ -255,7 +255,7 @@ Public Class VMControl : Inherits System.MarshalByRefObject
             If (m_FlatbedRackNumber < 1) Then
                 Return m_nNumberExpected
             Else
-                Select Case m_nNumberExpected
+                Select Case m_FlatbedRackNumber
                     Case 1
                         Return m_nNumberExpected1
                     Case 2
@@ -284,15 +284,19 @@ Public Class VMControl : Inherits System.MarshalByRefObject
 
     Public ReadOnly Property nNumberFound() As Integer Implements IVMControl.IVMControl.nNumberFound
         Get
-            Dim bTrueString As Boolean = True
             If (m_FlatbedRackNumber < 1) Then
                 Return m_nNumberFound
             Else
-                If (m_FlatbedRackNumber = bTrueString) Then
-                    Return m_nNumberFound1
-                Else
-                    Return -1
-                End If
+                Select Case m_FlatbedRackNumber
+                    Case 1
+                        Return m_nNumberFound1
+                    Case 2
+                        Return m_nNumberFound2
+                    Case 3
+                        Return m_nNumberFound3
+                    Case Else
+                        Return -1
+                End Select
             End If
         End Get
     End Property
@@ -312,15 +316,19 @@ Public Class VMControl : Inherits System.MarshalByRefObject
     End Property
     Public Property pOneDimensionalRackData() As String() Implements IVMControl.IVMControl.pOneDimensionalRackData
         Get
-            Dim bTrueString As Boolean = True
             If (m_FlatbedRackNumber < 1) Then
                 Return m_OneDimensionalRackData
             Else
-                If (m_FlatbedRackNumber = bTrueString) Then
-                    Return m_OneDimensionalRack1Data
-                Else
-                    Return Nothing
-                End If
+                Select Case m_FlatbedRackNumber
+                    Case 1
+                        Return m_OneDimensionalRack1Data
+                    Case 2
+                        Return m_OneDimensionalRack2Data
+                    Case 3
+                        Return m_OneDimensionalRack3Data
+                    Case Else
+                        Return Nothing
+                End Select
             End If
         End Get
         Set(ByVal Value() As String)
@@ -335,15 +343,19 @@ Public Class VMControl : Inherits System.MarshalByRefObject
     End Property
     Public Property pRackData() As String(,) Implements IVMControl.IVMControl.pRackData
         Get
-            Dim bTrueString As Boolean = True
             If (m_FlatbedRackNumber < 1) Then
                 Return m_RackData
             Else
-                If (m_FlatbedRackNumber = bTrueString) Then
-                    Return m_Rack1Data
-                Else
-                    Return Nothing
-                End If
+                Select Case m_FlatbedRackNumber
+                    Case 1
+                        Return m_Rack1Data
+                    Case 2
+                        Return m_Rack2Data
+                    Case 3
+                        Return m_Rack3Data
+                    Case Else
+                        Return Nothing
+                End Select
             End If
         End Get
         Set(ByVal Value(,) As String)
@@ -393,8 +405,8 @@ Public Class VMControl : Inherits System.MarshalByRefObject
             Return m_nTriggerType
         End Get
         Set(ByVal value As Integer)
-            ' A request only; m_nTriggerType changes only through pnTriggerType.
-            RaiseEvent LibCalled("nTriggerType")
+            ' A request only, e.g. 2 raises "nTriggerType2"; m_nTriggerType changes only through pnTriggerType.
+            RaiseEvent LibCalled("nTriggerType" & value.ToString)
         End Set
     End Property
     Public Property pnTriggerType() As Integer Implements IVMControl.IVMControl.pnTriggerType
@@ -423,7 +435,7 @@ Public Class VMControl : Inherits System.MarshalByRefObject
             Return m_FlatbedRackNumber
         End Get
         Set(ByVal Value As Integer)
-            If (Value < 3) Then
+            If (Value <= 3) Then
                 m_FlatbedRackNumber = Value
             End If
         End Set

@@ -29,7 +29,7 @@ Public Class VMControlTests
         m_Control.FailureMessage = "No rack"
         m_Control.nNumberExpected = 96
         m_Control.nTriggerType = 2
-        Assert.Equal({"VisibleFalse", "EnabledTrue", "BeepOnReadCompleteTrue", "FailureMessageNo rack", "NumberExpected96", "nTriggerType"}, m_Calls)
+        Assert.Equal({"VisibleFalse", "EnabledTrue", "BeepOnReadCompleteTrue", "FailureMessageNo rack", "NumberExpected96", "nTriggerType2"}, m_Calls)
         Assert.Equal({True, False, False, "", 0, 0}, {m_Control.Visible, m_Control.Enabled, m_Control.bBeepOnReadComplete, m_Control.FailureMessage, m_Control.nNumberExpected, m_Control.nTriggerType})
 
         m_Control.pVisible = False
@@ -73,10 +73,22 @@ Public Class VMControlTests
     End Sub
 
     <Fact>
-    Public Sub FlatbedRackNumberIgnoresThreeAndAbove()
-        m_Control.FlatbedRackNumber = 0
+    Public Sub FlatbedRackNumberSelectsTheRacksCounts()
+        Dim rack2(,) As String = {{"C1"}}
+        m_Control.pnNumberExpected = 96
+        m_Control.pnNumberFound = 95
+        m_Control.pnNumberExpected2 = 48
+        m_Control.pnNumberFound2 = 47
+        m_Control.pRack2Data = rack2
+        m_Control.FlatbedRackNumber = 2
+        Assert.Equal(2, m_Control.FlatbedRackNumber)
+        Assert.Equal({48, 47}, {m_Control.nNumberExpected, m_Control.nNumberFound})
+        Assert.Same(rack2, m_Control.pRackData)
+        m_Control.FlatbedRackNumber = 3
         m_Control.FlatbedRackNumber = 5
-        Assert.Equal(0, m_Control.FlatbedRackNumber)
+        Assert.Equal({3, 0, 0}, {m_Control.FlatbedRackNumber, m_Control.nNumberExpected, m_Control.nNumberFound})
+        m_Control.FlatbedRackNumber = 0
+        Assert.Equal({96, 95}, {m_Control.nNumberExpected, m_Control.nNumberFound})
     End Sub
 
     <Fact>

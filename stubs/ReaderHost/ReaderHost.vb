@@ -53,6 +53,8 @@ Module ReaderHost
                 m_Control.pnNumberExpected = CInt(strPropertyName.Substring("NumberExpected".Length))
             Case strPropertyName.StartsWith("FailureMessage")
                 m_Control.pFailureMessage = strPropertyName.Substring("FailureMessage".Length)
+            Case strPropertyName.StartsWith("nTriggerType")
+                m_Control.pnTriggerType = CInt(strPropertyName.Substring("nTriggerType".Length))
         End Select
     End Sub
 
